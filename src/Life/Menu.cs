@@ -1,0 +1,146 @@
+using System;
+using System.ComponentModel;
+using System.Windows.Forms;
+
+namespace Life
+{
+	public class Menu : System.Windows.Forms.Form
+	{
+		System.Windows.Forms.Button StandardButton;
+		System.Windows.Forms.Button DualButton;
+		System.Windows.Forms.Button ColoursButton;
+		System.Windows.Forms.Button button1;
+		System.Windows.Forms.Button btnAlternator;
+		System.ComponentModel.IContainer components = null;
+
+		public Menu()
+		{
+			InitializeComponent();
+		}
+		
+		/// <summary>
+		/// Each button opens a new window with ShowDialog, so the menu takes no clicks until that
+		/// window closes.
+		/// </summary>
+		void StandardButton_Click(object sender, EventArgs e)
+		{
+			new Life().ShowDialog();
+		}
+		
+		void DualButton_Click(object sender, EventArgs e)
+		{
+			new Test().ShowDialog();
+		}
+		
+		void ColoursButton_Click(object sender, EventArgs e)
+		{
+			new Colours().ShowDialog();
+		}
+		
+		void Menu_Load(object sender, EventArgs e)
+		{
+			
+		}
+		
+		void button1_Click(object sender, EventArgs e)
+		{
+			new Colours2().ShowDialog();
+		}
+		
+		void btnAlternator_Click(object sender, EventArgs e)
+		{
+			new Life4().ShowDialog();
+		}
+
+		protected override void Dispose( bool disposing )
+		{
+			if( disposing && components != null )
+			{
+				components.Dispose();
+			}
+			base.Dispose( disposing );
+		}
+
+		private void InitializeComponent()
+		{
+			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(Menu));
+			this.StandardButton = new System.Windows.Forms.Button();
+			this.DualButton = new System.Windows.Forms.Button();
+			this.ColoursButton = new System.Windows.Forms.Button();
+			this.button1 = new System.Windows.Forms.Button();
+			this.btnAlternator = new System.Windows.Forms.Button();
+			this.SuspendLayout();
+			// 
+			// StandardButton
+			// 
+			this.StandardButton.Location = new System.Drawing.Point(12, 12);
+			this.StandardButton.Name = "StandardButton";
+			this.StandardButton.Size = new System.Drawing.Size(91, 23);
+			this.StandardButton.TabIndex = 0;
+			this.StandardButton.Text = "Standard";
+			this.StandardButton.UseVisualStyleBackColor = true;
+			this.StandardButton.Click += new System.EventHandler(this.StandardButton_Click);
+			// 
+			// DualButton
+			// 
+			this.DualButton.Location = new System.Drawing.Point(12, 41);
+			this.DualButton.Name = "DualButton";
+			this.DualButton.Size = new System.Drawing.Size(91, 23);
+			this.DualButton.TabIndex = 1;
+			this.DualButton.Text = "Dual";
+			this.DualButton.UseVisualStyleBackColor = true;
+			this.DualButton.Click += new System.EventHandler(this.DualButton_Click);
+			// 
+			// ColoursButton
+			// 
+			this.ColoursButton.Location = new System.Drawing.Point(12, 70);
+			this.ColoursButton.Name = "ColoursButton";
+			this.ColoursButton.Size = new System.Drawing.Size(91, 23);
+			this.ColoursButton.TabIndex = 2;
+			this.ColoursButton.Text = "Colours";
+			this.ColoursButton.UseVisualStyleBackColor = true;
+			this.ColoursButton.Click += new System.EventHandler(this.ColoursButton_Click);
+			// 
+			// button1
+			// 
+			this.button1.Location = new System.Drawing.Point(12, 99);
+			this.button1.Name = "button1";
+			this.button1.Size = new System.Drawing.Size(91, 23);
+			this.button1.TabIndex = 3;
+			this.button1.Text = "Colours2";
+			this.button1.UseVisualStyleBackColor = true;
+			this.button1.Click += new System.EventHandler(this.button1_Click);
+			// 
+			// btnAlternator
+			// 
+			this.btnAlternator.Location = new System.Drawing.Point(12, 128);
+			this.btnAlternator.Name = "btnAlternator";
+			this.btnAlternator.Size = new System.Drawing.Size(91, 23);
+			this.btnAlternator.TabIndex = 4;
+			this.btnAlternator.Text = "Alternator";
+			this.btnAlternator.UseVisualStyleBackColor = true;
+			this.btnAlternator.Click += new System.EventHandler(this.btnAlternator_Click);
+			// 
+			// Menu
+			// 
+			this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
+			this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
+			this.ClientSize = new System.Drawing.Size(115, 166);
+			this.Controls.Add(this.btnAlternator);
+			this.Controls.Add(this.button1);
+			this.Controls.Add(this.ColoursButton);
+			this.Controls.Add(this.DualButton);
+			this.Controls.Add(this.StandardButton);
+			this.Icon = ((System.Drawing.Icon)(resources.GetObject("$this.Icon")));
+			this.MaximizeBox = false;
+			this.MaximumSize = new System.Drawing.Size(123, 200);
+			this.MinimizeBox = false;
+			this.MinimumSize = new System.Drawing.Size(123, 200);
+			this.Name = "Menu";
+			this.Text = "Life";
+			this.Load += new System.EventHandler(this.Menu_Load);
+			this.ResumeLayout(false);
+
+		}
+	}
+}

@@ -3,6 +3,8 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
+namespace Life {
+
 ///
 ///	  Life
 /// 
@@ -357,4 +359,5 @@ public class RGB
 	{
 		return new RGB((int)(r + (that.r - r) * percent), (int)(g + (that.g - g) * percent), (int)(b + (that.b - b) * percent));
 	}
+}
 }

@@ -143,6 +143,7 @@ namespace Life {
 			this.Name = "Life4";
 			this.Text = "Life4";
 			this.Load += new System.EventHandler(this.Life4_Load);
+			this.Paint += new System.Windows.Forms.PaintEventHandler(this.Colours_Paint);
 			this.ResumeLayout(false);
 		}
 

@@ -24,17 +24,17 @@ namespace Life
 		/// </summary>
 		void StandardButton_Click(object sender, EventArgs e)
 		{
-			new Life().ShowDialog();
+			new Life(100, 100, 10, 4).ShowDialog();
 		}
 		
 		void DualButton_Click(object sender, EventArgs e)
 		{
-			new Test().ShowDialog();
+			new Life4().ShowDialog();
 		}
 		
 		void ColoursButton_Click(object sender, EventArgs e)
 		{
-			new Colours().ShowDialog();
+			new Colours2().ShowDialog();
 		}
 		
 		void Menu_Load(object sender, EventArgs e)

@@ -644,6 +644,7 @@ namespace Landenex
 			{
 				if (LandenexGame.TrialTune > 3)
 				{
+					bTrialKilled = true;
 					Dead();
 				}
 			}
@@ -800,7 +801,7 @@ namespace Landenex
 			startSize,
 			endSize);
 			int val = LandenexGame.GeneralRandom.Next(0, 255);
-			Color col = new Color((byte)val, (byte)255, 0, (byte)255);
+			Color col = new Color((byte)val, (byte)255, (byte)0, (byte)255);
 			p.Tint = col;
 			LandenexGame.ParticleManager.AddParticle(p, 0);
 		}
@@ -925,6 +926,7 @@ namespace Landenex
 				if (Guide.IsTrialMode && goTimer + LandenexGame.TrialTimer > TIME_TRIAL_OVER)
 				{
 					LandenexGame.TrialTune = 3;
+					bTrialKilled = true;
 					Dead();
 				}
 
@@ -1132,7 +1134,7 @@ namespace Landenex
 				if (progress > 1) progress = 1;
 				if (progress < 0) progress = 0;
 				byte fade = (byte)(progress * 255f);
-				batch.Draw(LandenexGame.NoTitleBackground, fullScreen, new Color(255, 255, 255, fade));
+				batch.Draw(LandenexGame.NoTitleBackground, fullScreen, new Color(255, 255, 255, (int)fade));
 			}
 
 		}

@@ -128,7 +128,7 @@ namespace Landenex
 
             // Draw the current image on top of it if necessary
             byte bcolourStrength = (byte)(colourStrength * 255);
-            Color colour = new Color(255, 255, 255, bcolourStrength);
+            Color colour = new Color(255, 255, 255, (int)bcolourStrength);
             spriteBatch.Draw(images[stage], rect, colour);
 
            //updat the timer
@@ -148,7 +148,7 @@ namespace Landenex
         public void LoadData(string directory, int imageIdx)
         {
             // Load in all the images for the level, plus colour etc
-            String loadPath = "content/" + directory + "/picinfo.txt";
+            String loadPath = "Content/" + directory + "/picinfo.txt";
 
             using (StreamReader reader = new StreamReader(loadPath))
             {

@@ -360,23 +360,23 @@ namespace Landenex
 
 
             // The front screen and Press start images
-            NoTitleBackground = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/FartFade");
-            BlankWhite = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/BlankWhite");
-            TitleBackground = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/FartBackground");
-            PressStartScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/FartPressStart");
-            ExitUnSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/ExitUnSel");
-            ExitSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/ExitSel");
-            RetryUnSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/RetryUnSel");
-            RetrySel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/RetrySel");
-            BuyUnSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/BuyUnSel");
-            BuySel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/BuySel");
-            HiscoresLocalScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/HiscoresLocalScreen");
-            HiscoresOnlineScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/HiscoresOnlineScreen");
-            HiscoresTopOnlineScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/HiscoresTopOnlineScreen");
-            NoHiscoresGold = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/NoHiscoresGold");
-            NoHiscoresBuy = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/NoHiscoresBuy");
-            HiscoresWarning = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/HiscoresWarning");
-            CompInfo = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Frontmenu/CompInfo");
+            NoTitleBackground = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/FartFade");
+            BlankWhite = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/BlankWhite");
+            TitleBackground = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/FartBackground");
+            PressStartScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/FartPressStart");
+            ExitUnSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/ExitUnSel");
+            ExitSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/ExitSel");
+            RetryUnSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/RetryUnSel");
+            RetrySel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/RetrySel");
+            BuyUnSel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/BuyUnSel");
+            BuySel = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/BuySel");
+            HiscoresLocalScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/HiscoresLocalScreen");
+            HiscoresOnlineScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/HiscoresOnlineScreen");
+            HiscoresTopOnlineScreen = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/HiscoresTopOnlineScreen");
+            NoHiscoresGold = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/NoHiscoresGold");
+            NoHiscoresBuy = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/NoHiscoresBuy");
+            HiscoresWarning = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/HiscoresWarning");
+            CompInfo = LandenexGame.TheGame.Content.Load<Texture2D>("Content/FrontMenu/CompInfo");
             Buttons[0] = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Buttons/buttonA");
             Buttons[1] = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Buttons/buttonB");
             Buttons[2] = LandenexGame.TheGame.Content.Load<Texture2D>("Content/Buttons/buttonX");

@@ -150,7 +150,7 @@ namespace Landenex
                 byte bgCol = (byte)(backgroundfadeLevel * 255);
 
                 Rectangle bgRect = new Rectangle(0, 0, 1280, 720);
-                batch.Draw(LandenexGame.TitleBackground, bgRect, new Color(255, 255, 255, bgCol));
+                batch.Draw(LandenexGame.TitleBackground, bgRect, new Color(255, 255, 255, (int)bgCol));
             }
             // End is called before returning, so Begin and End stay paired.
             if (fadeLevel > 100)
@@ -162,7 +162,7 @@ namespace Landenex
 
             Rectangle rect = new Rectangle(0, 0, 1280, 720);
 
-            batch.Draw(LandenexGame.PressStartScreen, rect, new Color(255, 255, 255, Col));
+            batch.Draw(LandenexGame.PressStartScreen, rect, new Color(255, 255, 255, (int)Col));
 
 
             batch.End();

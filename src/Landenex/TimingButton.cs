@@ -804,19 +804,19 @@ namespace Landenex
 					byte ambFull = (byte)(ambVal * 255.0f);
 
 					Rectangle bounds = new Rectangle((int)Position.X - radius, (int)Position.Y - radius, 2 * radius, 2 * radius);
-					spriteBatch.Draw(image, bounds, new Color(255, 255, 255, ambFull));
+					spriteBatch.Draw(image, bounds, new Color(255, 255, 255, (int)ambFull));
 
 					if (alpha > 0.0f) {
 						ambVal = percFull * percOff;
 						ambFull = (byte)(ambVal * 255.0f);
 
-						spriteBatch.Draw(imageBlank, bounds, new Color(255, 255, 255, ambFull));
+						spriteBatch.Draw(imageBlank, bounds, new Color(255, 255, 255, (int)ambFull));
 					} else if (alpha < 0.0f) {
 						// Draw grey for thorns to detac with
 						ambVal = percFull * percOff;
 						ambFull = (byte)(ambVal * 255.0f);
 
-						spriteBatch.Draw(imageGrey, bounds, new Color(255, 255, 255, ambFull));
+						spriteBatch.Draw(imageGrey, bounds, new Color(255, 255, 255, (int)ambFull));
 					}
 
 					break;

@@ -597,13 +597,13 @@ namespace Landenex
 
             // The rest of this is format
             if (iseconds > 999)
-                timeString = timeString + iseconds + "." + icentiseconds + " seconds ";
+                timeString = timeString + iseconds + "." + icentiseconds.ToString("00") + " seconds ";
             else if (iseconds > 99)
-                timeString = timeString + "  " + iseconds + "." + icentiseconds + " seconds ";
+                timeString = timeString + "  " + iseconds + "." + icentiseconds.ToString("00") + " seconds ";
             else if (iseconds > 9)
-                timeString = timeString + "    " + iseconds + "." + icentiseconds + " seconds ";
+                timeString = timeString + "    " + iseconds + "." + icentiseconds.ToString("00") + " seconds ";
             else
-                timeString = timeString + "     " + iseconds + "." + icentiseconds + " seconds ";
+                timeString = timeString + "     " + iseconds + "." + icentiseconds.ToString("00") + " seconds ";
 
             return timeString;
         }

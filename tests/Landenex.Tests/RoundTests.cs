@@ -383,5 +383,6 @@ public class RoundTests
         Assert.Equal("    12.34 seconds ", LandenexGame.ScoreToString(1234));
         Assert.Equal("  123.45 seconds ", LandenexGame.ScoreToString(12345));
         Assert.Equal("1234.56 seconds ", LandenexGame.ScoreToString(123456));
+        Assert.Equal("    17.04 seconds ", LandenexGame.ScoreToString(1704));
     }
 }

@@ -3,14 +3,15 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 
+# The two WinForms programs' tests run under Mono with xunit's console runner.
+xunit_console="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: //')xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
+
 # --- Life 1 (VB) ---
 dotnet build tests/Life1.Tests/Life1.Tests.vbproj
-life1_runner="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: //')xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
-timeout 900 xvfb-run -a mono "$life1_runner" tests/Life1.Tests/bin/Debug/net48/Life1.Tests.dll -parallel none -noshadow
+timeout 900 xvfb-run -a mono "$xunit_console" tests/Life1.Tests/bin/Debug/net48/Life1.Tests.dll -parallel none -noshadow
 
 # --- Life menu (C#) ---
 dotnet build tests/LifeMenu.Tests/LifeMenu.Tests.csproj
-xunit_console="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: //')xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 xvfb-run -a mono "$xunit_console" tests/LifeMenu.Tests/bin/Debug/net48/LifeMenu.Tests.dll
 
 # --- Landenex ---

@@ -137,6 +137,16 @@ public class FrontEndTests
         return Process.Start(start);
     }
 
+    // The program ends by itself within 8 s, with exit code 0; one that doesn't is killed
+    private static void AssertEndsCleanly(Process game, string whyNot)
+    {
+        bool exited = game.WaitForExit(8000);
+        if (!exited)
+            game.Kill();
+        Assert.True(exited, whyNot);
+        Assert.Equal(0, game.ExitCode);
+    }
+
     [Fact]
     public void ExitEndsTheProgram()
     {
@@ -151,11 +161,7 @@ public class FrontEndTests
             }
             GameFixture.Press("Up", game.Id); // New Game wraps to Exit
             GameFixture.Press("a", game.Id);
-            bool exited = game.WaitForExit(8000);
-            if (!exited)
-                game.Kill();
-            Assert.True(exited, "still running");
-            Assert.Equal(0, game.ExitCode);
+            AssertEndsCleanly(game, "still running");
         }
     }
 
@@ -177,11 +183,7 @@ public class FrontEndTests
             System.Threading.Thread.Sleep(3000);
             Assert.False(game.HasExited, "the crash screen stays until Escape");
             GameFixture.Press("Escape", game.Id);
-            bool exited = game.WaitForExit(8000);
-            if (!exited)
-                game.Kill();
-            Assert.True(exited, "Escape did not close the crash screen");
-            Assert.Equal(0, game.ExitCode);
+            AssertEndsCleanly(game, "Escape did not close the crash screen");
         }
     }
 }

@@ -64,10 +64,11 @@ Public Class Form1
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         For n = 1 To maxrnd
-            ' Int(449 * Rnd()) gives 0..448. Repeated hits set the same cell again, so fewer than
-            ' maxrnd distinct cells come alive.
-            Wert1 = Int(Breite * Rnd())
-            Wert2 = Int(Höhe * Rnd())
+            ' Int(448 * Rnd()) + 1 gives 1..448, the columns that Play updates, and rows likewise
+            ' 1..298. Repeated hits set the same cell again, so fewer than maxrnd distinct cells
+            ' come alive.
+            Wert1 = Int((Breite - 1) * Rnd()) + 1
+            Wert2 = Int((Höhe - 1) * Rnd()) + 1
             life(Wert1, Wert2) = 1
         Next
         For m = 1 To Höhe
@@ -82,7 +83,9 @@ Public Class Form1
     End Sub
    
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        ' One Play click runs at most 10000 generations.
+        ' One Play click runs at most 10000 generations. raus is cleared here, not at the end, so
+        ' that a Pause ends a run started by a second Play click and the run beneath it too.
+        raus = 0
         For cnt As Integer = 1 To 10000
             ' DoEvents lets the Pause click set raus and lets the picture refresh while this loop
             ' holds the UI thread.
@@ -91,7 +94,7 @@ Public Class Form1
             ' Rows stop at 1 and 298 so m-1 and m+1 stay inside 0..299. Rows do not wrap.
             For m = 1 To 298
                 If raus = 1 Then Exit For
-                For n = 0 To 449
+                For n = 1 To 448
                     state = life(n, m)
                     nb1 = life(n, m - 1)
                     If n > 1 Then nb2 = life(n - 1, m - 1) ' nb:neighbour, E,SE,S,SW,W,NW,N,NE
@@ -162,8 +165,6 @@ Public Class Form1
             Next
             PictureBox1.Image = bmp
         Next
-        ' raus is cleared so the next Play click runs again instead of exiting at once.
-        raus = 0
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
@@ -176,6 +177,7 @@ Public Class Form1
         Y = (e.Y)
         col.Color = Color.FromArgb(rot2, gruen2, blau2)
         rect.FillRectangle(col, X, Y, 2, 2)
+        If Y > 0 And X > 0 And X < 898 And Y < 598 Then life2(Int(X / 2D), Int(Y / 2D)) = 1
     End Sub
 
     Private Sub PictureBox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseMove
@@ -264,9 +266,9 @@ Public Class Form1
     End Sub
 
     Private Sub Panel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Panel1.Click
-        rot3 = 70
-        gruen3 = 68
-        blau3 = 89
+        rot3 = 67
+        gruen3 = 78
+        blau3 = 84
         Panel18.BackColor = Color.FromArgb(rot3, gruen3, blau3)
     End Sub
 

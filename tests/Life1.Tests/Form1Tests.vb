@@ -76,6 +76,28 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    ' Row 0 and column 0 are outside the grid that Play updates: no hidden cell there may touch row 1.
+    <Fact>
+    Public Sub FillRandomSeedsOnlyTheGridThatPlayUpdates()
+        Using f = Open()
+            Click(f, "Button4")
+            Click(f, "Button1")
+            Dim before(2, 448) As Integer
+            For m = 1 To 2
+                For n = 1 To 448
+                    If Cell(f, n, m) = CellColour Then before(m, n) = 1
+                Next
+            Next
+            OneGeneration(f)
+            For n = 1 To 448
+                Dim west = If(n = 1, 448, n - 1), east = If(n = 448, 1, n + 1)
+                Dim sum = before(1, west) + before(1, east) + before(2, west) + before(2, n) + before(2, east)
+                Dim alive = sum = 3 Or (sum = 2 And before(1, n) = 1)
+                Assert.Equal(If(alive, CellColour, Background), Cell(f, n, 1))
+            Next
+        End Using
+    End Sub
+
     <Fact>
     Public Sub PlayRunsConwayGenerationsUntilPauseAndAgain()
         Using f = Open()
@@ -103,6 +125,9 @@ Public Class Form1Tests
             Assert.Equal({Background, CellColour, Background}, {Cell(f, 448, 50), Cell(f, 1, 50), Cell(f, 2, 50)})
             Assert.Equal({CellColour, CellColour}, {Cell(f, 1, 49), Cell(f, 1, 51)})
             Assert.Equal({Background, Background}, {Cell(f, 448, 49), Cell(f, 449, 50)})
+            OneGeneration(f)
+            Assert.Equal({CellColour, CellColour, CellColour}, {Cell(f, 448, 50), Cell(f, 1, 50), Cell(f, 2, 50)})
+            Assert.Equal(Background, Cell(f, 449, 50))
         End Using
     End Sub
 

@@ -67,6 +67,8 @@ public class Life: System.Windows.Forms.Form
 		InitializeCells();
 		timer.Tick += new EventHandler(this.TimerHandler);
 		timer.Interval = 30;
+		// The timer is no component of the window, so disposing the window releases it here.
+		this.Disposed += delegate { timer.Dispose(); };
 		Start();
 	}
 
@@ -140,6 +142,8 @@ public class Life: System.Windows.Forms.Form
 		this.statusBar.TabIndex = 1;
 		this.statusBar.Text = "Stopped";
 		this.Controls.Add(this.statusBar);
+		// The status bar docks below the grid, so the client area, menu in place, grows by its height.
+		this.ClientSize = new System.Drawing.Size(width+1, height+1+this.statusBar.Height);
 	}
 
 	private void TimerHandler(object obj, System.EventArgs args)

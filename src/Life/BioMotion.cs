@@ -77,15 +77,15 @@ namespace Life
 				}
 
 				RecordedData.Add(Direction);
-				// After 100 moves the codes are written comma-separated, replacing the file, and
-				// capture stops until the next click.
+				// After 100 moves the codes are written comma-separated, replacing the file in the
+				// user's documents folder, and capture stops until the next click.
 				if (RecordedData.Count >= 100){
 					string RecordedString = "";
 					foreach (int Direc in RecordedData){
 						RecordedString += Direc.ToString() + ",";
 					}
 					RecordedString = RecordedString.Trim(',');
-					System.IO.File.WriteAllText(@"C:\biomotiondata.txt",RecordedString);
+					System.IO.File.WriteAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "biomotiondata.txt"),RecordedString);
 
 					this.BackColor = System.Drawing.Color.Empty;
 					RecordedData.Clear();

@@ -235,6 +235,7 @@ namespace Life
 			this.Text = "Life - Colours";
 			this.Load += new System.EventHandler(this.Colours2_Load);
 			this.Paint += new System.Windows.Forms.PaintEventHandler(this.Colours_Paint);
+			this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.Colours2_FormClosing);
 			this.ResumeLayout(false);
 			this.PerformLayout();
 
@@ -491,8 +492,8 @@ namespace Life
 				InitializeGrid(GreenGrid);
 			if (!BDead)
 				InitializeGrid(BlueGrid);
-			// The loop runs on the UI thread. DoEvents lets the Stop click be handled so that
-			// Cancelled can end it. The finally clears Cancelled so the next Go runs.
+			// The loop runs on the UI thread. DoEvents lets the Stop click, or the window closing, be
+			// handled so that Cancelled can end it. The finally clears Cancelled so the next Go runs.
 			try{
 				while (!Cancelled){
 					if (!RDead)
@@ -513,6 +514,7 @@ namespace Life
 		}
 		
 		void ResetGrids(){
+			GridBitmap.Dispose();
 			GridBitmap = new Bitmap(GridSizeX, GridSizeY);
 			ColorGrid = new Cell[GridSizeX, GridSizeY];
 			RedGrid = new bool[GridSizeX, GridSizeY];
@@ -526,6 +528,11 @@ namespace Life
 			GoButton.Enabled = true;
 			ResetButton.Enabled = true;
 			StopButton.Enabled = false;
+		}
+
+		void Colours2_FormClosing(object sender, System.Windows.Forms.FormClosingEventArgs e)
+		{
+			Cancelled = true;
 		}
 
 		/// <summary>

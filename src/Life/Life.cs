@@ -144,6 +144,7 @@ namespace Life {
 			this.Text = "Life4";
 			this.Load += new System.EventHandler(this.Life4_Load);
 			this.Paint += new System.Windows.Forms.PaintEventHandler(this.Colours_Paint);
+			this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.Life4_FormClosing);
 			this.ResumeLayout(false);
 		}
 
@@ -368,6 +369,10 @@ namespace Life {
 			cboAlgorithm2.Enabled = true;
 			cboErosion.Enabled = true;
 			btnReset.Enabled = true;
+		}
+
+		private void Life4_FormClosing(object sender, System.Windows.Forms.FormClosingEventArgs e) {
+			Cancelled = true;
 		}
 
 		private void btnReset_Click(object sender, System.EventArgs e) {

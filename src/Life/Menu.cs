@@ -20,21 +20,24 @@ namespace Life
 		
 		/// <summary>
 		/// Each button opens a new window with ShowDialog, so the menu takes no clicks until that
-		/// window closes.
+		/// window closes, and disposes it then.
 		/// </summary>
 		void StandardButton_Click(object sender, EventArgs e)
 		{
-			new Life(100, 100, 10, 4).ShowDialog();
+			using (Life life = new Life(100, 100, 10, 4))
+				life.ShowDialog();
 		}
 		
 		void DualButton_Click(object sender, EventArgs e)
 		{
-			new Life4().ShowDialog();
+			using (Life4 life4 = new Life4())
+				life4.ShowDialog();
 		}
 		
 		void ColoursButton_Click(object sender, EventArgs e)
 		{
-			new Colours2().ShowDialog();
+			using (Colours2 colours = new Colours2())
+				colours.ShowDialog();
 		}
 		
 		void Menu_Load(object sender, EventArgs e)
@@ -44,12 +47,14 @@ namespace Life
 		
 		void button1_Click(object sender, EventArgs e)
 		{
-			new Colours2().ShowDialog();
+			using (Colours2 colours = new Colours2())
+				colours.ShowDialog();
 		}
 		
 		void btnAlternator_Click(object sender, EventArgs e)
 		{
-			new Life4().ShowDialog();
+			using (Life4 life4 = new Life4())
+				life4.ShowDialog();
 		}
 
 		protected override void Dispose( bool disposing )

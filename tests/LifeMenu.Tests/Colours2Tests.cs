@@ -70,6 +70,12 @@ namespace LifeMenu.Tests
 		}
 
 		[Fact]
+		public void ClosingTheWindowEndsGo()
+		{
+			Colours(f => Assert.True(Ui.CloseEndsGo(f, "GoButton")));
+		}
+
+		[Fact]
 		public void ResetClears()
 		{
 			Colours(f => {

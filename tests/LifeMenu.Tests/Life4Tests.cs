@@ -56,6 +56,12 @@ namespace LifeMenu.Tests
 		}
 
 		[Fact]
+		public void ClosingTheWindowEndsGo()
+		{
+			Alternator(f => Assert.True(Ui.CloseEndsGo(f, "btnGo")));
+		}
+
+		[Fact]
 		public void ResetReseedsByErosion()
 		{
 			Alternator(f => {

@@ -52,6 +52,20 @@ namespace LifeMenu.Tests
 			Click(form, go);
 		}
 
+		/// <summary>Closes the form from inside its Go loop; true when the close alone ended the loop within two seconds.</summary>
+		public static bool CloseEndsGo(Form form, string go)
+		{
+			bool ended = true;
+			using (var timer = new Timer { Interval = 2000 })
+			{
+				timer.Tick += delegate { timer.Stop(); ended = false; Set(form, "Cancelled", true); };
+				timer.Start();
+				form.BeginInvoke(new MethodInvoker(form.Close));
+				Click(form, go);
+			}
+			return ended;
+		}
+
 		public static int Count(bool[,] grid)
 		{
 			int n = 0;
@@ -74,6 +88,14 @@ namespace LifeMenu.Tests
 			Form opened = Ui.Open(button, f => shown = f.Visible);
 			Assert.IsType(form, opened);
 			Assert.True(shown);
+			Assert.True(opened.IsDisposed);
+		}
+
+		[Fact]
+		public void ClosingStandardReleasesItsRunningTimer()
+		{
+			Form opened = Ui.Open("StandardButton", f => Assert.True(Ui.Get<Timer>(f, "timer").Enabled));
+			Assert.False(Ui.Get<Timer>(opened, "timer").Enabled);
 		}
 	}
 }

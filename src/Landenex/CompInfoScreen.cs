@@ -78,7 +78,7 @@ namespace Landenex
                 alpha = (byte)((fadeLevel / 1) * byte.MaxValue);
             // Fade-out alpha replaces fade-in alpha; 0.25 remaining gives alpha 63.
             if (fadeOutLevel < 10)
-                alpha = (byte)((fadeOutLevel / 1) * byte.MaxValue);
+                alpha = (byte)((MathHelper.Max(fadeOutLevel, 0) / 1) * byte.MaxValue);
 
             LandenexGame.Device.Clear(Color.White);
 

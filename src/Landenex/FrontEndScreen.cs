@@ -291,7 +291,7 @@ namespace Landenex
             if (fadeLevel < 1)
                 alpha = (byte)((fadeLevel / 1) * byte.MaxValue);
             if (fadeOutLevel < 10)
-                alpha = (byte)((fadeOutLevel / 1) * byte.MaxValue);
+                alpha = (byte)((MathHelper.Max(fadeOutLevel, 0) / 1) * byte.MaxValue);
 
             // Render a full screen sprite with the requested image
             batch.Begin(SpriteSortMode.Deferred, BlendState.NonPremultiplied);

@@ -270,7 +270,7 @@ namespace Landenex
                 alpha = (byte)((fadeLevel / 1) * byte.MaxValue);
             // As on the front menu, the fade-out alpha overrides the fade-in.
             if (fadeOutLevel < 10)
-                alpha = (byte)((fadeOutLevel / 1) * byte.MaxValue);
+                alpha = (byte)((MathHelper.Max(fadeOutLevel, 0) / 1) * byte.MaxValue);
 
             LandenexGame.Device.Clear(Color.White);
 

@@ -503,7 +503,7 @@ namespace Landenex
                     bool bCreateTable = true;
 
                     // First try to load any current high scores from disk
-                    StorageContainer container = OpenContainer(StorageDevice, "SavedData");
+                    using StorageContainer container = OpenContainer(StorageDevice, "SavedData");
                     String filename = HIGHSCORES_FILE;
 
                     if (container.FileExists(filename))
@@ -649,18 +649,25 @@ namespace Landenex
             if (!PlayerIndexExtensions.CanSaveOrLoadGame() || scores == null)
                 return;
 
-            // Create a new container, or use an existing one (which also creates one if it doesn't exist
-            StorageContainer container = OpenContainer(StorageDevice, "SavedData");
-            String filename = HIGHSCORES_FILE;
-
-            using (Stream file = container.CreateFile(filename))
+            // A failed save, such as a removed storage device, keeps the scores in the table unsaved
+            try
             {
-                BinaryWriter fileWriter = new BinaryWriter(file);
+                // Create a new container, or use an existing one (which also creates one if it doesn't exist
+                using StorageContainer container = OpenContainer(StorageDevice, "SavedData");
+                String filename = HIGHSCORES_FILE;
 
-                scores.save(fileWriter);
-                fileWriter.Close();
+                using (Stream file = container.CreateFile(filename))
+                {
+                    BinaryWriter fileWriter = new BinaryWriter(file);
+
+                    scores.save(fileWriter);
+                    fileWriter.Close();
+                }
+                container.Dispose();
             }
-            container.Dispose();
+            catch
+            {
+            }
 
             return;
         }

@@ -182,7 +182,8 @@ namespace Landenex
             }
 
             if (nextPopup != null)
-                nextPopup.PassButtonPress(button, gameTime);
+                if (!nextPopup.PassButtonPress(button, gameTime))
+                    return false;
 
             return true;
         }

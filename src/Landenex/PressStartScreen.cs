@@ -141,7 +141,7 @@ namespace Landenex
                 Col = (byte)((fadeLevel / 1) * 255);
 
             if (fadeOutLevel < 10)
-                Col = (byte)((fadeOutLevel / 1) * 255);
+                Col = (byte)((MathHelper.Max(fadeOutLevel, 0) / 1) * 255);
 
             batch.Begin(SpriteSortMode.Deferred, BlendState.NonPremultiplied);
 

@@ -190,8 +190,10 @@ namespace Landenex
                 // cancelled, so the track is not restarted.
                 if (idx == playingBackIdx)
                 {
+                    // The easing starts from the volume heard, where a cancelled fade left it.
                     // changeVolume is only set when the target differs, so an equal request leaves
                     // -1, meaning nothing to ease.
+                    playingVolume = playingBackground.Volume;
                     if (playingVolume != vol)
                     {
                         changeVolume = vol;
@@ -258,6 +260,7 @@ namespace Landenex
                     // silence, then faded in by the branch below. The new instance is always
                     // looped, whatever loop flag the first PlayBackground call had.
                     playingBackground.Stop();
+                    playingBackground.Dispose();
                     playingBackground = background[requestedBackIdx - 1].CreateInstance();
                     playingBackground.IsLooped = true;
                     playingBackground.Volume = 0.00001f;
@@ -350,6 +353,7 @@ namespace Landenex
             if (playingBackground != null)
             {
                 playingBackground.Stop();
+                playingBackground.Dispose();
                 playingBackground = null;
             }
         }

@@ -525,7 +525,7 @@ namespace Landenex
 						if (!bPressedLoop) {
 							if (MessageTo != null)
 							{
-								MessageTo.TimingButtonClicked(this, type, owner, -1.0f, secondPercFull, true);
+								MessageTo.TimingButtonClicked(this, type, owner, -1.0f, currentPercFull, true);
 							}
 
 							bPressedLoop = true;

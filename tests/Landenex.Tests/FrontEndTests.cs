@@ -4,6 +4,7 @@ using System.IO;
 using Landenex;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.GamerServices;
+using Microsoft.Xna.Framework.Graphics;
 using Xunit;
 
 // The start, the front end and the crash screen, driven with the keyboard as a player drives them
@@ -36,6 +37,35 @@ public class FrontEndTests
         Assert.True(OnFrontEnd());
         Assert.True(fx.WaitFor(() => LandenexGame.StorageDevice != null && LandenexGame.ControllerIdx == PlayerIndex.One));
         Assert.True(fx.Do(() => PlayerIndexExtensions.CanSaveOrLoadGame()));
+    }
+
+    [Fact]
+    public void StartsFadeOutEndsWithoutAFlash()
+    {
+        fx.ToFrontEnd(true);
+        Assert.True(fx.WaitFor(() => ((PressStartScreen)LandenexGame.CurrentScreen).fadeLevel <= 100, 15));
+        GameFixture.Press("Return");
+        // The frame drawn when the fade has just passed zero, before the next update leaves the
+        // screen, looks like the fade's end: no start image
+        Color[] centre = fx.Do(() =>
+        {
+            PressStartScreen screen = (PressStartScreen)LandenexGame.CurrentScreen;
+            Color[] c = new Color[2];
+            using (RenderTarget2D target = new RenderTarget2D(LandenexGame.Device, 1280, 720))
+                for (int i = 0; i < 2; i++)
+                {
+                    screen.fadeOutLevel = i == 0 ? 0f : 0.001f;
+                    if (i == 1)
+                        screen.Update(new GameTime(TimeSpan.Zero, TimeSpan.FromSeconds(1 / 60.0)), fx.Game);
+                    LandenexGame.Device.SetRenderTarget(target);
+                    screen.Draw(new GameTime());
+                    LandenexGame.Device.SetRenderTarget(null);
+                    target.GetData(0, new Rectangle(640, 360, 1, 1), c, i, 1);
+                }
+            return c;
+        });
+        Assert.Equal(centre[0], centre[1]);
+        Assert.True(OnFrontEnd());
     }
 
     [Fact]

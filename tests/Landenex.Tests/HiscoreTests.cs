@@ -268,6 +268,23 @@ public class HiscoreTests
         }
     }
 
+    [Fact]
+    public void AScoreThatCannotBeSavedStaysInTheTable()
+    {
+        PressStart();
+        File.Delete(SaveFile);
+        Directory.CreateDirectory(SaveFile); // The save file can't be made
+        try
+        {
+            fx.Do(() => fx.Game.AddLifeGameHighscore(Gamer.SignedInGamers[PlayerIndex.One], 800));
+            Assert.Contains(Gamertag + " 800", fx.Do(() => Rows(LandenexGame.Scores)));
+        }
+        finally
+        {
+            Directory.Delete(SaveFile);
+        }
+    }
+
     // The rules
 
     [Fact]

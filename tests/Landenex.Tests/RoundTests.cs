@@ -197,6 +197,9 @@ public class RoundTests
         Assert.Equal(2, fx.Do(() => Get<SelectionPopup>("retryPopup").CurrentSelected));
         GameFixture.Press("a"); // Exit
         Assert.True(fx.WaitFor(() => LandenexGame.CurrentScreen == LandenexGame.FrontScreen, 3));
+        // B at once, while the title music fades in: the music still comes up to its volume
+        GameFixture.Press("b");
+        Assert.True(fx.WaitFor(() => LandenexGame.SoundManager.PlayingBackground.Volume == LandenexGame.MUSIC_VOLUME, 5));
     }
 
     [Fact]

@@ -44,15 +44,15 @@ Public Class Form1
         rot = 60 ' Background
         gruen = 70
         blau = 78
-        Panel19.BackColor = Color.FromArgb(60, 70, 78)
+        Panel19.BackColor = Color.FromArgb(rot, gruen, blau)
         rot3 = 75 ' Track
         gruen3 = 78
         blau3 = 100
-        Panel18.BackColor = Color.FromArgb(75, 78, 100)
+        Panel18.BackColor = Color.FromArgb(rot3, gruen3, blau3)
         rot2 = 251 ' Farbe der Zelle
         gruen2 = 240
         blau2 = 67
-        Panel17.BackColor = Color.FromArgb(251, 240, 67)
+        Panel17.BackColor = Color.FromArgb(rot2, gruen2, blau2)
         PictureBox1.BackColor = Color.FromArgb(rot, gruen, blau)
 
         Flag = -1 'Zustand des ersten Buttons

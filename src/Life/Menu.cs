@@ -9,7 +9,7 @@ namespace Life
 		System.Windows.Forms.Button StandardButton;
 		System.Windows.Forms.Button DualButton;
 		System.Windows.Forms.Button ColoursButton;
-		System.Windows.Forms.Button button1;
+		System.Windows.Forms.Button Colours2Button;
 		System.Windows.Forms.Button btnAlternator;
 		System.ComponentModel.IContainer components = null;
 
@@ -45,7 +45,7 @@ namespace Life
 			
 		}
 		
-		void button1_Click(object sender, EventArgs e)
+		void Colours2Button_Click(object sender, EventArgs e)
 		{
 			using (Colours2 colours = new Colours2())
 				colours.ShowDialog();
@@ -72,7 +72,7 @@ namespace Life
 			this.StandardButton = new System.Windows.Forms.Button();
 			this.DualButton = new System.Windows.Forms.Button();
 			this.ColoursButton = new System.Windows.Forms.Button();
-			this.button1 = new System.Windows.Forms.Button();
+			this.Colours2Button = new System.Windows.Forms.Button();
 			this.btnAlternator = new System.Windows.Forms.Button();
 			this.SuspendLayout();
 			// 
@@ -106,15 +106,15 @@ namespace Life
 			this.ColoursButton.UseVisualStyleBackColor = true;
 			this.ColoursButton.Click += new System.EventHandler(this.ColoursButton_Click);
 			// 
-			// button1
+			// Colours2Button
 			// 
-			this.button1.Location = new System.Drawing.Point(12, 99);
-			this.button1.Name = "button1";
-			this.button1.Size = new System.Drawing.Size(91, 23);
-			this.button1.TabIndex = 3;
-			this.button1.Text = "Colours2";
-			this.button1.UseVisualStyleBackColor = true;
-			this.button1.Click += new System.EventHandler(this.button1_Click);
+			this.Colours2Button.Location = new System.Drawing.Point(12, 99);
+			this.Colours2Button.Name = "Colours2Button";
+			this.Colours2Button.Size = new System.Drawing.Size(91, 23);
+			this.Colours2Button.TabIndex = 3;
+			this.Colours2Button.Text = "Colours2";
+			this.Colours2Button.UseVisualStyleBackColor = true;
+			this.Colours2Button.Click += new System.EventHandler(this.Colours2Button_Click);
 			// 
 			// btnAlternator
 			// 
@@ -132,7 +132,7 @@ namespace Life
 			this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
 			this.ClientSize = new System.Drawing.Size(115, 166);
 			this.Controls.Add(this.btnAlternator);
-			this.Controls.Add(this.button1);
+			this.Controls.Add(this.Colours2Button);
 			this.Controls.Add(this.ColoursButton);
 			this.Controls.Add(this.DualButton);
 			this.Controls.Add(this.StandardButton);

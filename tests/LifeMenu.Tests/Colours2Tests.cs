@@ -8,7 +8,7 @@ namespace LifeMenu.Tests
 	/// <summary>The "Colours2" window: one rule per colour channel on a 200 by 200 grid.</summary>
 	public class Colours2Tests
 	{
-		static void Colours(Action<Form> check) { Ui.Open("button1", check); }
+		static void Colours(Action<Form> check) { Ui.Open("Colours2Button", check); }
 
 		static Color Colour(Form f, int x, int y)
 		{

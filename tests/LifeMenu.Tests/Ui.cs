@@ -80,7 +80,7 @@ namespace LifeMenu.Tests
 		[InlineData("StandardButton", typeof(global::Life.Life))]
 		[InlineData("DualButton", typeof(global::Life.Life4))]
 		[InlineData("ColoursButton", typeof(global::Life.Colours2))]
-		[InlineData("button1", typeof(global::Life.Colours2))]
+		[InlineData("Colours2Button", typeof(global::Life.Colours2))]
 		[InlineData("btnAlternator", typeof(global::Life.Life4))]
 		public void EachButtonOpensItsForm(string button, Type form)
 		{

@@ -39,7 +39,7 @@ namespace Life
 		System.Windows.Forms.Label RedLabel;
 		System.Windows.Forms.Label GreenLabel;
 		System.Windows.Forms.Label BlueLabel;
-		System.Windows.Forms.Label label1;
+		System.Windows.Forms.Label ErosionLabel;
 
 		System.Drawing.Bitmap GridBitmap;
 		System.Drawing.Graphics objGraphics;
@@ -77,7 +77,7 @@ namespace Life
 			this.RedLabel = new System.Windows.Forms.Label();
 			this.GreenLabel = new System.Windows.Forms.Label();
 			this.BlueLabel = new System.Windows.Forms.Label();
-			this.label1 = new System.Windows.Forms.Label();
+			this.ErosionLabel = new System.Windows.Forms.Label();
 			this.SuspendLayout();
 			// 
 			// GoButton
@@ -197,16 +197,16 @@ namespace Life
 			this.BlueLabel.TabIndex = 9;
 			this.BlueLabel.Text = "Blue";
 			// 
-			// label1
+			// ErosionLabel
 			// 
-			this.label1.AutoSize = true;
-			this.label1.BackColor = System.Drawing.Color.Transparent;
-			this.label1.ForeColor = System.Drawing.Color.White;
-			this.label1.Location = new System.Drawing.Point(354, 415);
-			this.label1.Name = "label1";
-			this.label1.Size = new System.Drawing.Size(42, 13);
-			this.label1.TabIndex = 10;
-			this.label1.Text = "Erosion";
+			this.ErosionLabel.AutoSize = true;
+			this.ErosionLabel.BackColor = System.Drawing.Color.Transparent;
+			this.ErosionLabel.ForeColor = System.Drawing.Color.White;
+			this.ErosionLabel.Location = new System.Drawing.Point(354, 415);
+			this.ErosionLabel.Name = "ErosionLabel";
+			this.ErosionLabel.Size = new System.Drawing.Size(42, 13);
+			this.ErosionLabel.TabIndex = 10;
+			this.ErosionLabel.Text = "Erosion";
 			// 
 			// Colours
 			// 
@@ -214,7 +214,7 @@ namespace Life
 			this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
 			this.BackColor = System.Drawing.Color.Black;
 			this.ClientSize = new System.Drawing.Size(492, 466);
-			this.Controls.Add(this.label1);
+			this.Controls.Add(this.ErosionLabel);
 			this.Controls.Add(this.BlueLabel);
 			this.Controls.Add(this.GreenLabel);
 			this.Controls.Add(this.RedLabel);

@@ -143,7 +143,7 @@ namespace Life {
 			this.Name = "Life4";
 			this.Text = "Life4";
 			this.Load += new System.EventHandler(this.Life4_Load);
-			this.Paint += new System.Windows.Forms.PaintEventHandler(this.Colours_Paint);
+			this.Paint += new System.Windows.Forms.PaintEventHandler(this.Life4_Paint);
 			this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.Life4_FormClosing);
 			this.ResumeLayout(false);
 		}
@@ -296,7 +296,7 @@ namespace Life {
 		/// <summary>
 		/// This repaints the last drawn generation scaled to the client area.
 		/// </summary>
-		private void Colours_Paint(	System.Object sender, System.Windows.Forms.PaintEventArgs e) {
+		private void Life4_Paint(	System.Object sender, System.Windows.Forms.PaintEventArgs e) {
 			objGraphics.DrawImage( GridBitmap, this.ClientRectangle);
 		}
 

@@ -86,7 +86,7 @@ public class Life: System.Windows.Forms.Form
 		{
 			// With maxLives 10, i = 5 gives percent 0.5 and colour (223, 127, 0). i = maxLives
 			// lands exactly on yellow.
-			temp = startTemp.lerp(endTemp, (float)i / (float)maxLives);
+			temp = startTemp.lerp(endTemp, (float)i / maxLives);
 			brush[i] = new SolidBrush(Color.FromArgb(255, temp.r, temp.g, temp.b));
 		}
 	}

@@ -85,7 +85,7 @@ namespace Landenex
             // Render a full screen sprite with the requested image
             batch.Begin(SpriteSortMode.Deferred, BlendState.NonPremultiplied);
 
-            Rectangle r = new Rectangle(0, 0, 1280, 720);
+            Rectangle r = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
             batch.Draw(LandenexGame.NoTitleBackground, r, new Color(255, 255, 255, 255));
 
 
@@ -97,7 +97,7 @@ namespace Landenex
 
 
 
-            Rectangle dst = new Rectangle(0, 0, 1280, 720);
+            Rectangle dst = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
             batch.Draw(LandenexGame.CompInfo, dst, new Color(255, 255, 255, (int)alpha));
     
             batch.End();

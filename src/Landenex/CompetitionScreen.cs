@@ -1096,7 +1096,7 @@ namespace Landenex
 
 		public void DrawScene(SpriteBatch batch, float elapsed)
 		{
-			Rectangle fullScreen = new Rectangle(0, 0, 1280, 720);
+			Rectangle fullScreen = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
 			batch.Draw(LandenexGame.BlankWhite, fullScreen, new Color(64, 64, 64, 255));
 
 			Color lightCol0 = GetLightColor(0, 255);
@@ -1141,7 +1141,7 @@ namespace Landenex
 
 		public override void Draw(GameTime gameTime)
 		{
-			Rectangle fullScreen = new Rectangle(0, 0, 1280, 720);
+			Rectangle fullScreen = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
 			batch.Begin(SpriteSortMode.Deferred, BlendState.NonPremultiplied);
 
 			float elapsed = (float)gameTime.ElapsedGameTime.TotalSeconds;

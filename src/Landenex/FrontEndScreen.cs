@@ -302,7 +302,7 @@ namespace Landenex
             {
                 byte backalpha;
                 backalpha = (byte)(backgroundfadeLevel * (float)byte.MaxValue);
-                Rectangle r = new Rectangle(0, 0, 1280, 720);
+                Rectangle r = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
                 
                 if (bFromStart)
                     batch.Draw(LandenexGame.TitleBackground, r, new Color(255, 255, 255, (int)backalpha));
@@ -317,14 +317,14 @@ namespace Landenex
                 return;
             }
 
-            Rectangle dst = new Rectangle(0, 0, 1280, 720);
+            Rectangle dst = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
 
             batch.Draw(LandenexGame.TitleBackground, dst, new Color(255, 255, 255, (int)alpha));
 
             int height = 80;
             int width = 400;
             // Centres the 400-wide buttons on a 1280 screen: x = 640 - 200 = 440.
-            int xpos = 1280/2 - width/2;
+            int xpos = ScreenSize.ScreenWidth/2 - width/2;
             int ypos = 310;
             // Trial mode shows the extra Buy option, so the list starts 30 pixels higher.
             if (Guide.IsTrialMode)

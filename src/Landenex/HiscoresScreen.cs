@@ -277,7 +277,7 @@ namespace Landenex
             // Render a full screen sprite with the requested image
             batch.Begin(SpriteSortMode.Deferred, BlendState.NonPremultiplied);
 
-            Rectangle r = new Rectangle(0, 0, 1280, 720);
+            Rectangle r = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
             batch.Draw(LandenexGame.NoTitleBackground, r, new Color(255, 255, 255, 255));
 
             
@@ -291,7 +291,7 @@ namespace Landenex
 
 
 
-            Rectangle dst = new Rectangle(0, 0, 1280, 720);
+            Rectangle dst = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
             if (bLocal)
             {
                 batch.Draw(LandenexGame.HiscoresLocalScreen, dst, new Color(255, 255, 255, (int)alpha));

@@ -254,8 +254,8 @@ namespace Landenex
         public LandenexGame()
         {
             graphics = new GraphicsDeviceManager(this);
-            graphics.PreferredBackBufferWidth = 1280;
-            graphics.PreferredBackBufferHeight = 720;
+            graphics.PreferredBackBufferWidth = ScreenSize.ScreenWidth;
+            graphics.PreferredBackBufferHeight = ScreenSize.ScreenHeight;
 
             contentManager = new ContentManager(Services);
             contentManager.RootDirectory = "Content";

@@ -139,7 +139,7 @@ namespace Landenex
         {
             // Centres the popup on a 1280 by 720 screen. For example, margins of 100 and 50 give a
             // 1080 by 620 area at (100, 50).
-            rectangle= new Rectangle(xmargin, ymargin, 1280 - 2 * xmargin, 720 - 2 * ymargin);
+            rectangle= new Rectangle(xmargin, ymargin, ScreenSize.ScreenWidth - 2 * xmargin, ScreenSize.ScreenHeight - 2 * ymargin);
         }
 
         //Draw all the buttons on    this popup

@@ -149,7 +149,7 @@ namespace Landenex
             {
                 byte bgCol = (byte)(backgroundfadeLevel * 255);
 
-                Rectangle bgRect = new Rectangle(0, 0, 1280, 720);
+                Rectangle bgRect = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
                 batch.Draw(LandenexGame.TitleBackground, bgRect, new Color(255, 255, 255, (int)bgCol));
             }
             // End is called before returning, so Begin and End stay paired.
@@ -160,7 +160,7 @@ namespace Landenex
                 return;
             }
 
-            Rectangle rect = new Rectangle(0, 0, 1280, 720);
+            Rectangle rect = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
 
             batch.Draw(LandenexGame.PressStartScreen, rect, new Color(255, 255, 255, (int)Col));
 

@@ -813,28 +813,28 @@ namespace Landenex
 			{
 				if (Guide.IsTrialMode && LandenexGame.TrialTune > 2)
 				{
-					voiceToPlay = 4;
+					voiceToPlay = SoundManager.PART_TRIAL;
 				}
 				else if (goTimer > 100f)
 				{
-					voiceToPlay = 5;
+					voiceToPlay = SoundManager.PART_OVERGOOD;
 				}
 				else
 				{
-					voiceToPlay = 6;
+					voiceToPlay = SoundManager.PART_OVERBAD;
 				}
 			}
 			else if (goTimer < 10f)
 			{
-				voiceToPlay = 1;
+				voiceToPlay = SoundManager.PART_WELCOME2;
 			}
 			else if (fartLevel > 0.95f)
 			{
-				voiceToPlay = 2;
+				voiceToPlay = SoundManager.PART_GOOD;
 			}
 			else
 			{
-				voiceToPlay = 3;
+				voiceToPlay = SoundManager.PART_BAD;
 			}
 
 			if (voiceToPlay >= 0)
@@ -894,7 +894,7 @@ namespace Landenex
 			{
 				cheerVolume = CHEER_VOLUME;
 				CheckAndPlaybackground(1);
-				LandenexGame.SoundManager.PlayVoice(0);
+				LandenexGame.SoundManager.PlayVoice(SoundManager.PART_WELCOME1);
 				newGameTimer -= elapsed;
 				if (newGameTimer <= 0f)
 				{

@@ -176,7 +176,7 @@ namespace Landenex
 			(byte)LandenexGame.GeneralRandom.Next(0, 256),
 			(byte)LandenexGame.GeneralRandom.Next(0, 256));
 
-			lightChangeTotalTime[idx] = (float)0.5f + (float)(3f * LandenexGame.GeneralRandom.NextDouble());
+			lightChangeTotalTime[idx] = 0.5f + (float)(3f * LandenexGame.GeneralRandom.NextDouble());
 			if (idx == 0)
 			{
 				lightChangeTotalTime[idx] += 3f;
@@ -200,7 +200,7 @@ namespace Landenex
 			byte G = (byte)(maxCol * (ratio * lightCol[idx].G + (1f - ratio) * nextLightCol[idx].G));
 			byte B = (byte)(maxCol * (ratio * lightCol[idx].B + (1f - ratio) * nextLightCol[idx].B));
 
-			return new Color((int)R, (int)G, (int)B, (int)255);
+			return new Color((int)R, (int)G, (int)B, 255);
 		}
 
 		/// <summary>
@@ -269,21 +269,21 @@ namespace Landenex
 			totalTime = 20f;
 			numButtons = 8;
 			buttons = new MovingButton[8];
-			buttons[0] = new MovingButton(0, (int)0);
+			buttons[0] = new MovingButton(0, 0);
 			buttons[0].Time = 3f;
-			buttons[1] = new MovingButton(1, (int)1);
+			buttons[1] = new MovingButton(1, 1);
 			buttons[1].Time = 5f;
-			buttons[2] = new MovingButton(2, (int)2);
+			buttons[2] = new MovingButton(2, 2);
 			buttons[2].Time = 7f;
-			buttons[3] = new MovingButton(3, (int)3);
+			buttons[3] = new MovingButton(3, 3);
 			buttons[3].Time = 9f;
-			buttons[4] = new MovingButton(0, (int)0);
+			buttons[4] = new MovingButton(0, 0);
 			buttons[4].Time = 13f;
-			buttons[5] = new MovingButton(1, (int)1);
+			buttons[5] = new MovingButton(1, 1);
 			buttons[5].Time = 15f;
-			buttons[6] = new MovingButton(1, (int)1);
+			buttons[6] = new MovingButton(1, 1);
 			buttons[6].Time = 17f;
-			buttons[7] = new MovingButton(3, (int)3);
+			buttons[7] = new MovingButton(3, 3);
 			buttons[7].Time = 19f;
 
 			nextButton = 0;

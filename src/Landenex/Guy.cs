@@ -104,7 +104,7 @@ namespace Landenex
             gen = LandenexGame.GeneralRandom.Next(20, 40);
             maxLife = LandenexGame.GeneralRandom.Next(200, 700);
 
-            LandenexGame.MainScreen.AddFartParticle(new Vector2((float)x, (float)y), size, dist, gen, maxLife);
+            LandenexGame.MainScreen.AddFartParticle(new Vector2(x, y), size, dist, gen, maxLife);
         }
 
         public void OnPressed()

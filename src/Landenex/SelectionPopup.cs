@@ -76,7 +76,7 @@ namespace Landenex
                 }
                 else
                 {
-                    float abs = (float)Math.Abs(Y);
+                    float abs = Math.Abs(Y);
                     // 0.5 deadzone. Positive Y is stick up.
                     if (abs > 0.5f)
                     {

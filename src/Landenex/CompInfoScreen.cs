@@ -89,14 +89,6 @@ namespace Landenex
             batch.Draw(LandenexGame.NoTitleBackground, r, new Color(255, 255, 255, 255));
 
 
-            bool bSignedIn = false;
-            SignedInGamer gamer = Gamer.SignedInGamers[LandenexGame.ControllerIdx];
-            if (gamer != null)
-                if (gamer.Privileges.AllowOnlineSessions)
-                    bSignedIn = true;
-
-
-
             Rectangle dst = new Rectangle(0, 0, ScreenSize.ScreenWidth, ScreenSize.ScreenHeight);
             batch.Draw(LandenexGame.CompInfo, dst, new Color(255, 255, 255, (int)alpha));
     

@@ -324,8 +324,6 @@ namespace Landenex
                 }
             }
 
-            int paddevice = (int)LandenexGame.ControllerIdx;
-
             Vector2 soffset = new Vector2(230, 420);
             Vector2 translate = new Vector2(0, 0);
 

@@ -21,29 +21,29 @@ namespace Landenex
         }
 
         
-        public void RemoveParticle(Particle but)
+        public void RemoveParticle(Particle particle)
         {
-            int layer = but.Layer;
+            int layer = particle.Layer;
             // A Layer of -1 marks a particle that is in no layer, so removing it twice returns
             // here.
             if (layer < 0) return;
-            but.Layer = -1;
+            particle.Layer = -1;
 
-            if (particleList[layer] == but)
+            if (particleList[layer] == particle)
             {
-                particleList[layer] = but.Next;
+                particleList[layer] = particle.Next;
                 // Clearing Next matters because AddParticle does not reset it; a re-added particle
                 // would otherwise drag its old followers along.
-                but.Next = null;
+                particle.Next = null;
                 return;
             }
 
             for (Particle p = particleList[layer]; p.Next != null; p = p.Next)
             {
-                if (p.Next == but)
+                if (p.Next == particle)
                 {
-                    p.Next = but.Next;
-                    but.Next = null;
+                    p.Next = particle.Next;
+                    particle.Next = null;
                     return;
                 }
             }
@@ -68,12 +68,12 @@ namespace Landenex
             }
         }
 
-        public void AddParticle(Particle but, int layer)
+        public void AddParticle(Particle particle, int layer)
         {
             // If empty list, just put it on top.
             if (particleList[layer] == null)
             {
-                particleList[layer] = but;
+                particleList[layer] = particle;
             }
             // Otherwise, run to end of layer and insert.
             else
@@ -84,9 +84,9 @@ namespace Landenex
                 {
                     list = list.Next;
                 }
-                list.Next = but;
+                list.Next = particle;
             }
-            but.Layer = layer;
+            particle.Layer = layer;
         }
 
         public void UpdateAllParticles(float elapsed)
@@ -99,20 +99,20 @@ namespace Landenex
 
         public void UpdateParticles(int layer, float elapsed)
         {
-            for (Particle p = particleList[layer],li; p != null; p=li)
+            for (Particle p = particleList[layer], next; p != null; p = next)
             {
                 // Taken before Update so a particle may remove itself; removal nulls its Next and
                 // would end the walk early.
-                li = p.Next;
+                next = p.Next;
                 p.Update(elapsed);
             }
         }
 
         public void RenderParticles(int layer, SpriteBatch batch)
         {
-            for (Particle p = particleList[layer], li; p != null; p = li)
+            for (Particle p = particleList[layer], next; p != null; p = next)
             {
-                li = p.Next;
+                next = p.Next;
                 p.Render(batch);
             }
         }

@@ -422,7 +422,7 @@ namespace Landenex
 			currentAddPos++;
 		}
 
-		public void AddAlphaLoop(float pos, int loop) {
+		public void AddAlphaLoop(float alpha, int loop) {
             if (loop >= Loop_Offset)
             {
                 loop -= Loop_Offset;
@@ -431,7 +431,7 @@ namespace Landenex
 			// Convert loops into time
             float timeOffset = Delay_Time + (float)loop * loopLength;
 
-			AlphaTimes[currentAddAlpha].Alpha = pos;
+			AlphaTimes[currentAddAlpha].Alpha = alpha;
 			AlphaTimes[currentAddAlpha].Time = timeOffset;
 
 			currentAddAlpha++;
@@ -536,22 +536,22 @@ namespace Landenex
 
             switch (type)
             {
-                case Landenex.TimingButton.ButtonType_ButtonA:
+                case ButtonType_ButtonA:
 				    if (XInputHelper.GamePads[LandenexGame.ControllerIdx].APressed) {
 					    Clicked(false);
                     }
 				    break;
-                case Landenex.TimingButton.ButtonType_ButtonB:
+                case ButtonType_ButtonB:
 				    if (XInputHelper.GamePads[LandenexGame.ControllerIdx].BPressed) {
 					    Clicked(false);
                     }
 				    break;
-                case Landenex.TimingButton.ButtonType_ButtonX:
+                case ButtonType_ButtonX:
 				    if (XInputHelper.GamePads[LandenexGame.ControllerIdx].XPressed) {
 					    Clicked(false);
                     }
 				    break;
-                case Landenex.TimingButton.ButtonType_ButtonY:
+                case ButtonType_ButtonY:
 				    if (XInputHelper.GamePads[LandenexGame.ControllerIdx].YPressed) {
 					    Clicked(false);
                     }
@@ -628,7 +628,7 @@ namespace Landenex
 			}
 		}
 
-		public void Updatealpha(float goTime) {
+		public void UpdateAlpha(float goTime) {
 			AlphaTime prevAlphaTime = null;
 			AlphaTime nextAlphaTime = null;
 			bool bPrev = false;
@@ -751,7 +751,7 @@ namespace Landenex
 			CheckClicked(bPast, bCheckPast);
 
 			UpdatePosition(goTime);
-			Updatealpha(goTime);
+			UpdateAlpha(goTime);
 		}
 
 		public void Render(SpriteBatch spriteBatch)
@@ -768,10 +768,10 @@ namespace Landenex
 			}
 
 			switch (type) {
-				case Landenex.TimingButton.ButtonType_ButtonA:
-				case Landenex.TimingButton.ButtonType_ButtonB:
-				case Landenex.TimingButton.ButtonType_ButtonX:
-				case Landenex.TimingButton.ButtonType_ButtonY:
+				case ButtonType_ButtonA:
+				case ButtonType_ButtonB:
+				case ButtonType_ButtonX:
+				case ButtonType_ButtonY:
 					float percOn = 1.0f;
 					float percOff = 1.0f;
 

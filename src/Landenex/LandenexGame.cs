@@ -675,16 +675,16 @@ namespace Landenex
         // Used to encrypt the score into a code
         public int CreateCheckCode(int score)
         {
-            int unisCode = 0;
+            int checkCode = 0;
 
             // The random generator is seeded with the score so the code can be reproduced
             CheckRandom = new Random(score);
 
-            unisCode += CheckRandom.Next(26);
-            unisCode += 100 * CheckRandom.Next(26);
-            unisCode += 10000 * CheckRandom.Next(26);
+            checkCode += CheckRandom.Next(26);
+            checkCode += 100 * CheckRandom.Next(26);
+            checkCode += 10000 * CheckRandom.Next(26);
 
-            return unisCode;
+            return checkCode;
         }
 
 
